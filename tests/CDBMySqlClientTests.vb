@@ -1,4 +1,3 @@
-Imports System.Data
 Imports MySql.Data.MySqlClient
 Imports Xunit
 
@@ -14,8 +13,7 @@ Public Class CDBMySqlClientTests
         Dim db As New CDBMySqlClient()
         db.ConnectionString = "Server=localhost;Database=information_schema;Uid=POSClerk;Pwd=clerk"
         For Each cnn In {db.EstablishConnection("", "POS"), db.EstablishConnection(Nothing, "POS", "POSAdmin", "<password>")}
-            Dim table = db.List("SELECT CONCAT(CURRENT_USER(), ' ', DATABASE())", cnn)
-            Assert.Equal("POSClerk@localhost information_schema", table.Rows(0).Field(Of String)(0))
+            Assert.Equal("POSClerk@localhost information_schema", Who(db, cnn))
             cnn.Close()
         Next
         Assert.Throws(Of MySqlException)(Function() db.EstablishConnection("localhost", "POS", "POSClerk", "wrong"))

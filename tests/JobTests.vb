@@ -9,6 +9,20 @@ Imports Xunit
 Public MustInherit Class JobTests
     Protected MustOverride Function NewDb() As Object
 
+    ' The account and database that the connection's session runs as.
+    Protected Shared Function Who(ByVal db As Object, ByVal cnn As Object) As String
+        Dim table As DataTable = db.List("SELECT CONCAT(CURRENT_USER(), ' ', DATABASE())", cnn)
+        Return table.Rows(0).Field(Of String)(0)
+    End Function
+
+    ' A connection from appSettings whose session holds a table items of three rows.
+    Private Shared Function OpenWithItems(ByVal db As Object) As Object
+        Dim cnn = db.EstablishConnection()
+        db.sqlExecute("CREATE OR REPLACE TEMPORARY TABLE items (id INT, name VARCHAR(20), price INT)", cnn)
+        db.sqlExecute("INSERT INTO items VALUES (1, 'tea', 1), (2, 'cake', 1), (3, 'bun', 1)", cnn)
+        Return cnn
+    End Function
+
     <Fact>
     Public Sub OpensTheDatabaseNamedInAppSettings()
         Dim db = NewDb()
@@ -22,23 +36,19 @@ Public MustInherit Class JobTests
     Public Sub OpensANamedServerAsPOSAdminOrTheGivenAccount()
         Dim db = NewDb()
         Dim cnn = db.EstablishConnection("localhost", "POS")
-        Dim table As DataTable = db.List("SELECT CONCAT(CURRENT_USER(), ' ', DATABASE())", cnn)
-        Assert.Equal("POSAdmin@localhost POS", table.Rows(0).Field(Of String)(0))
+        Assert.Equal("POSAdmin@localhost POS", Who(db, cnn))
         cnn.Close()
         cnn = db.EstablishConnection("localhost", "POS", "POSClerk", "clerk")
-        table = db.List("SELECT CONCAT(CURRENT_USER(), ' ', DATABASE())", cnn)
-        Assert.Equal("POSClerk@localhost POS", table.Rows(0).Field(Of String)(0))
+        Assert.Equal("POSClerk@localhost POS", Who(db, cnn))
         cnn.Close()
     End Sub
 
     <Fact>
     Public Sub ListReturnsTheRowsOfAQuery()
         Dim db = NewDb()
-        Dim cnn = db.EstablishConnection()
-        db.sqlExecute("CREATE OR REPLACE TEMPORARY TABLE items (id INT, name VARCHAR(20))", cnn)
-        db.sqlExecute("INSERT INTO items VALUES (1, 'tea'), (2, 'cake')", cnn)
+        Dim cnn = OpenWithItems(db)
         Dim table As DataTable = db.List("SELECT id, name FROM items ORDER BY id", cnn)
-        Assert.Equal(2, table.Rows.Count)
+        Assert.Equal(3, table.Rows.Count)
         Assert.Equal(1, table.Rows(0).Field(Of Integer)("id"))
         Assert.Equal("cake", table.Rows(1).Field(Of String)("name"))
         cnn.Close()
@@ -47,9 +57,7 @@ Public MustInherit Class JobTests
     <Fact>
     Public Sub SqlExecuteReturnsTheRowsAnUpdateTouched()
         Dim db = NewDb()
-        Dim cnn = db.EstablishConnection()
-        db.sqlExecute("CREATE OR REPLACE TEMPORARY TABLE items (id INT, price INT)", cnn)
-        db.sqlExecute("INSERT INTO items VALUES (1, 1), (2, 1), (3, 1)", cnn)
+        Dim cnn = OpenWithItems(db)
         Assert.Equal(2, CInt(db.sqlExecute("UPDATE items SET price = 2 WHERE id < 3", cnn)))
         cnn.Close()
     End Sub
