@@ -76,7 +76,7 @@ Public Class CDBMSSQL
 
     Public Function sqlExecute(ByVal query As String, ByVal cnn As OleDbConnection) As Integer
         Dim noOfRows As Integer
-        Dim myCommand As New oleDbCommand(query, cnn)
+        Dim myCommand As New OleDbCommand(query, cnn)
         noOfRows = myCommand.ExecuteNonQuery()
 
         ' ExecuteNonQuery returns -1 for statements with no row count; the caller receives 0
