@@ -27,8 +27,7 @@ Public MustInherit Class JobTests
     Public Sub OpensTheDatabaseNamedInAppSettings()
         Dim db = NewDb()
         Dim cnn = db.EstablishConnection()
-        Dim table As DataTable = db.List("SELECT DATABASE()", cnn)
-        Assert.Equal("POS", table.Rows(0).Field(Of String)(0))
+        Assert.Equal("POSAdmin@localhost POS", Who(db, cnn))
         cnn.Close()
     End Sub
 
